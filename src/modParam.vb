@@ -354,8 +354,7 @@ Module modParam
         For j = 1 To n
             h(j) = hypot(x(j) - x(j - 1), y(j) - y(j - 1))
         Next j
-        Select Case ch
-            Case 0
+        If ch = 0 Then
                 dx(0) = (x(1) - x(0)) / h(1)
                 dx(1) = (x(2) - x(1)) / h(2)
                 dx(2) = (dx(1) - dx(0)) / (h(2) + h(1))
@@ -373,10 +372,11 @@ Module modParam
                 dy(1) = (y(n - 1) - y(n - 2)) / h(n - 1)
                 dy(2) = (dy(0) - dy(1)) / (h(n) + h(n - 1))
                 ty2 = dy(0) + dy(2) * h(n)
-
+        End If
+        Select Case ch
             ' Clamps the end slopes. Row 0 reduces to m = (tx1, ty1) and row n to m = (tx2, ty2),
-            ' as derivatives per unit of chord length.
-            Case 1
+            ' as derivatives per unit of chord length. ch = 0 takes these rows with the end slopes above.
+            Case 0, 1
                 aa(0) = 1
                 cc(0) = 0
                 dd(0) = tx1

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="Uploader.ashx.vb" Class="WebPhoto.Uploader" %>

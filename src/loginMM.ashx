@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="loginMM.ashx.vb" Class="WebPhoto.loginMM" %>

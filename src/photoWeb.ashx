@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="photoWeb.vb" Class="WebPhoto.photoWeb" %>
