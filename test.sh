@@ -2,7 +2,7 @@
 # Builds everything, starts the site with start.sh, runs the xunit tests with mono, then stops what it started.
 cd "$(dirname "$0")"
 dotnet build tests/WebPhoto.Tests.vbproj -nologo -v q || exit 1
-mkdir -p run
+rm -rf run/db; mkdir -p run
 setsid ./start.sh > run/start.log 2>&1 &
 site=$!
 for i in $(seq 120); do curl -sf -o /dev/null 'http://127.0.0.1:8080/photoWeb.ashx?action=getImg' && break; sleep 1; done

@@ -3,7 +3,7 @@ Module Module1
     Public strBaseCode As String = "YOUR_DB_PASSWORD"
     Public strBaseName As String = "MTMzc"
     Public strBasefigure As String = "figure"
-    Public strBaseIP As String = "203.0.113.10"
+    Public strBaseIP As String = If(ConfigurationManager.AppSettings("strBaseIP"), "203.0.113.10")
     Public strConnBase As String = "Persist Security Info=True;User ID=" + strBaseSa + ";Password=" & strBaseCode & ";database=" & strBaseName & ";server=" & strBaseIP & ";Connect Timeout=10"
     Public strConnFigure As String = "Persist Security Info=True;User ID=" + strBaseSa + ";Password=" & strBaseCode & ";database=" & strBasefigure & ";server=" & strBaseIP & ";Connect Timeout=10"
     Public strWWWimg As String = "https://images.example"

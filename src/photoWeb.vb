@@ -43,7 +43,7 @@ Partial Public Class photoWeb
     Public Sub GetSizeStock(ByVal context As HttpContext)
         Dim ItemNo As String = context.Request("ItemNo")
         Dim sql2 As String = "select * from ItemStock where ItemNo=@ItemNo"
-        Dim pubconnstr = "Persist Security Info=True;User ID=appuser;Password=<yourPassword>;database=zc_ep;server=203.0.113.10,6601;Connect Timeout=10"
+        Dim pubconnstr = If(ConfigurationManager.AppSettings("zc_ep"), "Persist Security Info=True;User ID=appuser;Password=<yourPassword>;database=zc_ep;server=203.0.113.10,6601;Connect Timeout=10")
 
         Dim conn As SqlConnection = New SqlConnection(pubconnstr)
         Dim da As SqlDataAdapter = New SqlDataAdapter()
