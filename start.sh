@@ -5,7 +5,7 @@ set -e
 cd "$(dirname "$0")"
 dotnet build src/WebPhoto.vbproj -nologo -v q
 dotnet build stubs/Stubs.vbproj -nologo -v q
-mkdir -p run
+mkdir -p run src/wxImg src/wx_img/mens
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
 mono stubs/bin/Stubs.exe src/App_Data run/db &
 MONO_IOMAP=all fastcgi-mono-server4 --applications=/:"$PWD/src" --socket=tcp:127.0.0.1:9000 --printlog &

@@ -7,4 +7,6 @@ Module Module1
     Public strConnBase As String = "Persist Security Info=True;User ID=" + strBaseSa + ";Password=" & strBaseCode & ";database=" & strBaseName & ";server=" & strBaseIP & ";Connect Timeout=10"
     Public strConnFigure As String = "Persist Security Info=True;User ID=" + strBaseSa + ";Password=" & strBaseCode & ";database=" & strBasefigure & ";server=" & strBaseIP & ";Connect Timeout=10"
     Public strWWWimg As String = "https://images.example"
+    Public strWxApi As String = If(ConfigurationManager.AppSettings("strWxApi"), "https://api.weixin.qq.com")
+    Public strWxImg As String = If(ConfigurationManager.AppSettings("strWxImg"), "D:\MTM\wx_img\")
 End Module

@@ -7,7 +7,7 @@ Public Class Uploader : Implements System.Web.IHttpHandler
     Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
         Dim file As HttpPostedFile = context.Request.Files.Get(0)
         Dim root As String
-        root = context.Server.MapPath("\\")
+        root = context.Server.MapPath("~/")
         Dim goalFileName As String
         goalFileName = root + "wxImg\" + System.IO.Path.GetFileName(file.FileName)
         file.SaveAs(goalFileName)

@@ -11,9 +11,9 @@ Public Class WebForm1
     End Sub
 
     Private Function MensImagePath(ByVal file As String) As String
-        Dim baseDir As String = System.IO.Path.GetFullPath(Server.MapPath("wx_img\mens")).TrimEnd("\"c)
-        Dim fullPath As String = System.IO.Path.GetFullPath(baseDir & "\" + file)
-        If Not fullPath.StartsWith(baseDir & "\", StringComparison.OrdinalIgnoreCase) Then
+        Dim baseDir As String = System.IO.Path.GetFullPath(Server.MapPath("wx_img\mens")).TrimEnd(System.IO.Path.DirectorySeparatorChar)
+        Dim fullPath As String = System.IO.Path.GetFullPath(baseDir & System.IO.Path.DirectorySeparatorChar + file)
+        If Not fullPath.StartsWith(baseDir & System.IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
             Throw New System.Web.HttpException(400, "Invalid file name.")
         End If
         Return fullPath

@@ -143,7 +143,7 @@ Partial Public Class photoWeb
         Dim encryptedData = context.Request("encryptedData")
         Dim result = New Dictionary(Of String, Object)()
         Dim web As WebClient = New WebClient()
-        Dim url2 = "https://api.weixin.qq.com/sns/jscode2session?appid=<yourAppId>" +
+        Dim url2 = strWxApi + "/sns/jscode2session?appid=<yourAppId>" +
      "&secret=<yourAppSecret>&js_code=" + code +
       "&grant_type=authorization_code"
 
@@ -220,14 +220,14 @@ Partial Public Class photoWeb
             sql = "insert into ImgInfo (ImgName,ImgUrl,BasicsInfo_ID,infoid)values(@ImgName,@ImgUrl,@BasicsInfo_ID,@infoid)"
             Dim sqlcmd3 As SqlCommand = New SqlCommand(sql, turn)
             sqlcmd3.Parameters.AddWithValue("@ImgName", img1)
-            sqlcmd3.Parameters.AddWithValue("@ImgUrl", "D:\MTM\wx_img\" + img1)
+            sqlcmd3.Parameters.AddWithValue("@ImgUrl", strWxImg + img1)
             sqlcmd3.Parameters.AddWithValue("@BasicsInfo_ID", If(cardid, ""))
             sqlcmd3.Parameters.AddWithValue("@infoid", id)
             sqlcmd3.ExecuteNonQuery()
             sql = "insert into ImgInfo (ImgName,ImgUrl,BasicsInfo_ID,infoid)values(@ImgName,@ImgUrl,@BasicsInfo_ID,@infoid)"
             Dim sqlcmd4 As SqlCommand = New SqlCommand(sql, turn)
             sqlcmd4.Parameters.AddWithValue("@ImgName", img2)
-            sqlcmd4.Parameters.AddWithValue("@ImgUrl", "D:\MTM\wx_img\" + img2)
+            sqlcmd4.Parameters.AddWithValue("@ImgUrl", strWxImg + img2)
             sqlcmd4.Parameters.AddWithValue("@BasicsInfo_ID", If(cardid, ""))
             sqlcmd4.Parameters.AddWithValue("@infoid", id)
             sqlcmd4.ExecuteNonQuery()
@@ -284,9 +284,9 @@ Partial Public Class photoWeb
             Dim stream As New System.IO.MemoryStream(arr)
             Dim bitMap1 As New System.Drawing.Bitmap(stream)
 
-            Dim baseDir As String = Path.GetFullPath("D:\MTM\wx_img\")
+            Dim baseDir As String = Path.GetFullPath(strWxImg)
             Dim s1 = Path.GetFullPath(Path.Combine(baseDir, ph + ".jpg"))
-            If Not String.Equals(Path.GetDirectoryName(s1).TrimEnd("\"c), baseDir.TrimEnd("\"c), StringComparison.OrdinalIgnoreCase) Then
+            If Not String.Equals(Path.GetDirectoryName(s1).TrimEnd(Path.DirectorySeparatorChar), baseDir.TrimEnd(Path.DirectorySeparatorChar), StringComparison.OrdinalIgnoreCase) Then
                 Return "F"
             End If
             bitMap1.Save(s1, System.Drawing.Imaging.ImageFormat.Jpeg)

@@ -7,6 +7,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Module Site
     Public ReadOnly Client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
+    Public ReadOnly SiteRoot As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src"))
 
     Public Function [Get](url As String) As HttpResponseMessage
         Return Client.GetAsync(url).Result
