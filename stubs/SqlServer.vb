@@ -188,14 +188,10 @@ Public Class SqlServer
         WriteDone(w, &HFD, 0, 0)
     End Sub
 
-    ' RPC: the procedure as 0xFFFF and a well-known id (10 is sp_executesql) or by name, option flags, then
+    ' RPC: 0xFFFF and a well-known procedure id (SqlClient sends 10, sp_executesql), option flags, then
     ' parameters: name, status flags, TYPE_INFO and value.
     Private Sub WriteRpc(w As BinaryWriter, db As SqliteConnection, r As BinaryReader)
-        Dim nameLength = r.ReadUInt16()
-        Dim procedure = If(nameLength = &HFFFF, "#" & r.ReadUInt16(), New String(r.ReadChars(nameLength)))
-        If procedure <> "#10" AndAlso Not procedure.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
-            Throw New NotSupportedException("Only sp_executesql is supported by this stand-in, not " & procedure & ".")
-        End If
+        If r.ReadUInt16() <> &HFFFF OrElse r.ReadUInt16() <> 10 Then Throw New NotSupportedException("Only sp_executesql is supported by this stand-in.")
         r.ReadUInt16()
         Dim values As New List(Of KeyValuePair(Of String, Object))
         While r.BaseStream.Position < r.BaseStream.Length

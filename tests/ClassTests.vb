@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Globalization
 Imports System.Threading
 Imports System.Web
 Imports System.Web.Hosting
