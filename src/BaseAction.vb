@@ -6,6 +6,8 @@ Imports Newtonsoft.Json.Linq
 Imports WebPhoto.PublicCommand
 Public Class BaseAction : Implements IHttpHandler, IRequiresSessionState
     Protected jss As New JavaScriptSerializer()
+    ' A JSONP callback must be a plain script name; any other callback is dropped.
+    Protected Shared ReadOnly callbackName As New System.Text.RegularExpressions.Regex("^[A-Za-z_$][0-9A-Za-z_$]*(\.[A-Za-z_$][0-9A-Za-z_$]*)*$")
 
     Public ReadOnly Property IsReusable() As Boolean Implements IHttpHandler.IsReusable
         Get
@@ -31,7 +33,7 @@ Public Class BaseAction : Implements IHttpHandler, IRequiresSessionState
             If (Not ex.InnerException Is Nothing) Then
                 info = ex.InnerException.Message
             End If
-            context.Response.Write("{""errmsg"":""" + info + """}")
+            context.Response.Write("{""errmsg"":" + jss.Serialize(info) + "}")
         End Try
     End Sub
 End Class

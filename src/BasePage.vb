@@ -18,13 +18,13 @@ Public Class BasePage
         Dim myLanguage As String = String.Empty
         If Request.Cookies.[Get]("global") Is Nothing Then
             If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
-                myLanguage = Request.UserLanguages(0).[ToString]().Trim()
+                myLanguage = Request.UserLanguages(0).Split(";"c)(0).Trim()
             End If
             CreateCookies(myLanguage)
         Else
             myLanguage = Request.Cookies.[Get]("global").Value.[ToString]().Trim()
         End If
-        If myLanguage <> String.Empty Then
+        If myLanguage <> String.Empty AndAlso CultureInfo.GetCultures(CultureTypes.AllCultures).Any(Function(c) String.Equals(c.Name, myLanguage, StringComparison.OrdinalIgnoreCase)) Then
             Thread.CurrentThread.CurrentUICulture = New CultureInfo(myLanguage)
             Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture(myLanguage)
         Else
@@ -54,7 +54,7 @@ Public Class BasePage
         Dim myLanguage As String = String.Empty
         If Request.Cookies.[Get]("global") Is Nothing Then
             If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
-                myLanguage = Request.UserLanguages(0).[ToString]().Trim()
+                myLanguage = Request.UserLanguages(0).Split(";"c)(0).Trim()
             End If
             CreateCookies(myLanguage)
         Else

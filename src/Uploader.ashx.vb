@@ -9,7 +9,8 @@ Public Class Uploader : Implements System.Web.IHttpHandler
         Dim root As String
         root = context.Server.MapPath("~/")
         Dim goalFileName As String
-        goalFileName = root + "wxImg\" + System.IO.Path.GetFileName(file.FileName)
+        goalFileName = root + "wxImg\" + System.IO.Path.GetFileName(file.FileName.Replace("\"c, "/"c))
+        If Not strImgTypes.Contains(System.IO.Path.GetExtension(goalFileName).ToLower()) Then Throw New HttpException(400, "Invalid file type.")
         file.SaveAs(goalFileName)
     End Sub
 

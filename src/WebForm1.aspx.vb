@@ -13,14 +13,14 @@ Public Class WebForm1
     Private Function MensImagePath(ByVal file As String) As String
         Dim baseDir As String = System.IO.Path.GetFullPath(Server.MapPath("wx_img\mens")).TrimEnd(System.IO.Path.DirectorySeparatorChar)
         Dim fullPath As String = System.IO.Path.GetFullPath(baseDir & System.IO.Path.DirectorySeparatorChar + file)
-        If Not fullPath.StartsWith(baseDir & System.IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
+        If Not fullPath.StartsWith(baseDir & System.IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) OrElse Not strImgTypes.Contains(System.IO.Path.GetExtension(fullPath).ToLower()) Then
             Throw New System.Web.HttpException(400, "Invalid file name.")
         End If
         Return fullPath
     End Function
 
     Protected Sub btnMpic_Click(sender As Object, e As EventArgs) Handles btnMpic.Click
-        If FileUp1.PostedFile Is Nothing = False Then
+        If FileUp1.HasFile Then
             Dim url As String
             Dim ImgPath As String    '获取上传文件的路径  
 
@@ -28,7 +28,7 @@ Public Class WebForm1
             Dim idx As Integer
 
             idx = ImgPath.LastIndexOf(".")
-            Dim filetp As String = ImgPath.Substring(idx)
+            Dim filetp As String = If(idx < 0, "", ImgPath.Substring(idx))
             url = txtOScode.Text
 
             Dim file As String
@@ -46,7 +46,7 @@ Public Class WebForm1
     End Sub
 
     Protected Sub btnSmallFabric_Click(sender As Object, e As EventArgs) Handles btnSmallFabric.Click
-        If FileUp1.PostedFile Is Nothing = False Then
+        If FileUp1.HasFile Then
             Dim url As String
             Dim ImgPath As String    '获取上传文件的路径  
 
@@ -54,7 +54,7 @@ Public Class WebForm1
             Dim idx As Integer
 
             idx = ImgPath.LastIndexOf(".")
-            Dim filetp As String = ImgPath.Substring(idx)
+            Dim filetp As String = If(idx < 0, "", ImgPath.Substring(idx))
             url = txtOScode.Text
 
             Dim file As String
@@ -72,7 +72,7 @@ Public Class WebForm1
     End Sub
 
     Protected Sub btnSmallDetail_Click(sender As Object, e As EventArgs) Handles btnSmallDetail.Click
-        If FileUp1.PostedFile Is Nothing = False Then
+        If FileUp1.HasFile Then
             Dim url As String
             Dim ImgPath As String    '获取上传文件的路径  
 
@@ -80,7 +80,7 @@ Public Class WebForm1
             Dim idx As Integer
 
             idx = ImgPath.LastIndexOf(".")
-            Dim filetp As String = ImgPath.Substring(idx)
+            Dim filetp As String = If(idx < 0, "", ImgPath.Substring(idx))
             url = txtOScode.Text
 
             Dim file As String

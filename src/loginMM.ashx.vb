@@ -44,7 +44,7 @@ Partial Public Class loginMM
             dic.Add("photoBe", sPath)
             dic.Add("arrMTM", "未选择" + msgStr)
         Else
-            If noStr = "测试" And pwdStr = "123" Then
+            If strTestNo <> "" AndAlso noStr = strTestNo And pwdStr = strTestPwd Then
                 dic.Add("MSG", "成功")
                 dic.Add("error", "no")
                 dic.Add("name", noStr)
@@ -95,10 +95,10 @@ Partial Public Class loginMM
         Catch ex As Exception
             cbStr = context.Request("jsonpCallback")
         End Try
-        If cbStr = Nothing Then cbStr = ""
-        If Not System.Text.RegularExpressions.Regex.IsMatch(cbStr, "^[A-Za-z_$][0-9A-Za-z_$]*(\.[A-Za-z_$][0-9A-Za-z_$]*)*$") Then cbStr = ""
+        If cbStr = Nothing Then cbStr = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(cbStr) Then cbStr = ""
         dic.Add("statusCode", 200)
-        context.Response.Write(cbStr + jss.Serialize(dic) & "")
+        context.Response.Write(If(cbStr = "", jss.Serialize(dic), cbStr + "(" + jss.Serialize(dic) + ")"))
     End Sub
 
 End Class

@@ -21,6 +21,8 @@ Partial Public Class photoWeb
     Dim objectContent As String = "More than just cloud."
     Dim localFilename As String = "<yourLocalFilename>"
     Dim downloadFilename As String = "<yourDownloadFilename>"
+    ' Keeps each upload's insert and its MAX(id) together, so that two uploads don't take the same id.
+    Shared ReadOnly uplodLock As New Object()
 
     Public Sub Get_photo(ByVal context As HttpContext)
 
@@ -43,7 +45,7 @@ Partial Public Class photoWeb
     Public Sub GetSizeStock(ByVal context As HttpContext)
         Dim ItemNo As String = context.Request("ItemNo")
         Dim sql2 As String = "select * from ItemStock where ItemNo=@ItemNo"
-        Dim pubconnstr = If(ConfigurationManager.AppSettings("zc_ep"), "Persist Security Info=True;User ID=appuser;Password=<yourPassword>;database=zc_ep;server=203.0.113.10,6601;Connect Timeout=10")
+        Dim pubconnstr = ConfigurationManager.AppSettings("zc_ep")
 
         Dim conn As SqlConnection = New SqlConnection(pubconnstr)
         Dim da As SqlDataAdapter = New SqlDataAdapter()
@@ -88,12 +90,13 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
 
 
         rm.Add("statusCode", 200)
         rm.Add("list", children)
-        context.Response.Write(callback + jss.Serialize(rm) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(rm), callback + "(" + jss.Serialize(rm) + ")"))
     End Sub
 
 
@@ -127,11 +130,12 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
 
 
         result.Add("phonenum", "ok")
-        context.Response.Write(callback + jss.Serialize(result) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(result), callback + "(" + jss.Serialize(result) + ")"))
 
 
     End Sub
@@ -157,13 +161,13 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
         result.Add("statusCode", 200)
         result.Add("ID", ID)
-        result.Add("session_key", session_key)
         Dim O As JavaScriptSerializer = New JavaScriptSerializer()
 
-        context.Response.Write(callback + O.Serialize(result) & "")
+        context.Response.Write(If(callback = "", O.Serialize(result), callback + "(" + O.Serialize(result) + ")"))
     End Sub
 
     Public Sub Wx_Uplod2(ByVal context As HttpContext)
@@ -204,15 +208,17 @@ Partial Public Class photoWeb
             sqlcmd2.Parameters.AddWithValue("@Name", If(name, ""))
             sqlcmd2.Parameters.AddWithValue("@CreateTime", t)
             sqlcmd2.Parameters.AddWithValue("@phonenum", If(phone, ""))
-            sqlcmd2.ExecuteNonQuery()
+            SyncLock uplodLock
+                sqlcmd2.ExecuteNonQuery()
 
 
-            sql = "select MAX(id) as id  from BasicsInfo"
-            Dim sqlcmd As SqlCommand = New SqlCommand(sql, turn)
+                sql = "select MAX(id) as id  from BasicsInfo"
+                Dim sqlcmd As SqlCommand = New SqlCommand(sql, turn)
 
-            da.SelectCommand = sqlcmd
-            dt.Reset()
-            da.Fill(dt)
+                da.SelectCommand = sqlcmd
+                dt.Reset()
+                da.Fill(dt)
+            End SyncLock
 
 
             Dim id As String = dt.Rows(0)("id")
@@ -245,10 +251,11 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
         Dim O As JavaScriptSerializer = New JavaScriptSerializer()
 
-        context.Response.Write(callback + O.Serialize(result) & "")
+        context.Response.Write(If(callback = "", O.Serialize(result), callback + "(" + O.Serialize(result) + ")"))
 
 
     End Sub
@@ -290,6 +297,7 @@ Partial Public Class photoWeb
                 Return "F"
             End If
             bitMap1.Save(s1, System.Drawing.Imaging.ImageFormat.Jpeg)
+            bitMap1.Dispose()
             Return ph + ".jpg"
         Catch e As Exception
 
@@ -393,7 +401,8 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
 
 
         re.Add("statusCode", 200)
@@ -403,7 +412,7 @@ Partial Public Class photoWeb
         Else
             re.Add("tip", "")
         End If
-        context.Response.Write(callback + jss.Serialize(re) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(re), callback + "(" + jss.Serialize(re) + ")"))
 
     End Sub
 
@@ -515,10 +524,11 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
         re.Add("statusCode", 200)
         re.Add("list", children)
-        context.Response.Write(callback + jss.Serialize(re) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(re), callback + "(" + jss.Serialize(re) + ")"))
 
 
     End Sub
@@ -671,10 +681,11 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
         re.Add("statusCode", 200)
         re.Add("list", children)
-        context.Response.Write(callback + jss.Serialize(re) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(re), callback + "(" + jss.Serialize(re) + ")"))
 
 
     End Sub
@@ -726,7 +737,7 @@ Partial Public Class photoWeb
             For colindex = 0 To dt1.Rows.Count - 1
                 If (dt.Rows(rowindex)("id").ToString().Trim() = dt1.Rows(colindex)("infoid").ToString().Trim()) Then
                     i = i + 1
-                    If (dt1.Rows(colindex)("ImgName").ToString().Contains("z")) Then
+                    If (dt1.Rows(colindex)("ImgName").ToString().EndsWith("z.jpg")) Then
                         imgname1 = dt1.Rows(colindex)("ImgName")
                     Else
                         imgname2 = dt1.Rows(colindex)("ImgName")
@@ -750,12 +761,13 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
 
 
         re.Add("statusCode", 200)
         re.Add("list", children)
-        context.Response.Write(callback + jss.Serialize(re) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(re), callback + "(" + jss.Serialize(re) + ")"))
     End Sub
 
     Public Sub Wx_GetListorder(ByVal context As HttpContext)
@@ -798,7 +810,7 @@ Partial Public Class photoWeb
         For colindex = 0 To dt1.Rows.Count - 1
             If (dt.Rows(index)("id").ToString().Trim() = dt1.Rows(colindex)("infoid").ToString().Trim()) Then
                 i = i + 1
-                If (dt1.Rows(colindex)("ImgName").ToString().Contains("z")) Then
+                If (dt1.Rows(colindex)("ImgName").ToString().EndsWith("z.jpg")) Then
                     imgname1 = dt1.Rows(colindex)("ImgName")
                 Else
                     imgname2 = dt1.Rows(colindex)("ImgName")
@@ -820,9 +832,10 @@ Partial Public Class photoWeb
         Catch ex As Exception
             callback = context.Request("jsonpCallback")
         End Try
-        If (callback = Nothing) Then callback = ""
+        If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
+        If Not callbackName.IsMatch(callback) Then callback = ""
         re.Add("statusCode", 200)
-        context.Response.Write(callback + jss.Serialize(re) & "")
+        context.Response.Write(If(callback = "", jss.Serialize(re), callback + "(" + jss.Serialize(re) + ")"))
     End Sub
 
 

@@ -75,6 +75,9 @@ Public Class ClassTests
         Assert.Equal("de-DE", context.Response.Cookies("global").Value)
         page = Open(Nothing, Nothing, context)
         Assert.Equal({"en-US", "en-US"}, {page.Culture, page.UICulture})
+        Assert.Equal("en-GB", Open("en-GB;q=0.8,de", Nothing, context).Culture)
+        Assert.Equal("en-GB", context.Response.Cookies("global").Value)
+        Assert.Equal("en-US", Open("de-DE", "no-such-culture", context).Culture)
     End Sub
 
     Private Sub Points(ParamArray p As Single())

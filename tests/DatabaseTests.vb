@@ -19,7 +19,7 @@ Public Class DatabaseTests
     <Fact>
     Public Sub MeasureTipWritesTheChoices()
         Dim id = NewRecord("170", "65", "男")
-        Assert.Equal("cb.done{""statusCode"":200}", Body([Get]("loginMM.ashx?action=measureTip&id=" & id & "&likeCloth=30&likeMTM=修身&likeTIP=备注&luLength=72&luSleeve=60&luTrou=100&luSize=L&lphoneVip=139&Callback=cb.done")))
+        Assert.Equal("cb.done({""statusCode"":200})", Body([Get]("loginMM.ashx?action=measureTip&id=" & id & "&likeCloth=30&likeMTM=修身&likeTIP=备注&luLength=72&luSleeve=60&luTrou=100&luSize=L&lphoneVip=139&Callback=cb.done")))
         Assert.Equal({"72", "60", "139", "L", "100", "修身", "30", "备注"}, Sql("MTMzc", "select uLength, uSleeve, phoneVip, uSize, uTrou, targetLT, Age, tip from BasicsInfo where id = @p0", id))
         Assert.Equal("{""statusCode"":200}", Body([Get]("loginMM.ashx?action=measureTip&id=" & id & "&Callback=alert(1)//")))
     End Sub
@@ -78,11 +78,12 @@ Public Class DatabaseTests
     Public Sub ListsShowRecordsWithTheirPhotos()
         Dim name = Unique("李")
         Dim id = NewRecord("175", "70", "男", name)
-        Sql("MTMzc", "insert into ImgInfo (ImgName, ImgUrl, BasicsInfo_ID, infoid) values ('1b.jpg', '', 'c1', @p0)", id)
-        Sql("MTMzc", "insert into ImgInfo (ImgName, ImgUrl, BasicsInfo_ID, infoid) values ('1z.jpg', '', 'c1', @p0)", id)
-        Assert.Contains("{""id"":" & id & ",""name"":""" & name & """,""time"":"""",""src1"":""https://images.example/wx_img/1z.jpg"",""src2"":""https://images.example/wx_img/1b.jpg""}",
+        ' Both photo names hold a z, as they do when the customer's name does; the front one ends in z.jpg.
+        Sql("MTMzc", "insert into ImgInfo (ImgName, ImgUrl, BasicsInfo_ID, infoid) values ('zoe1b.jpg', '', 'c1', @p0)", id)
+        Sql("MTMzc", "insert into ImgInfo (ImgName, ImgUrl, BasicsInfo_ID, infoid) values ('zoe1z.jpg', '', 'c1', @p0)", id)
+        Assert.Contains("{""id"":" & id & ",""name"":""" & name & """,""time"":"""",""src1"":""https://images.example/wx_img/zoe1z.jpg"",""src2"":""https://images.example/wx_img/zoe1b.jpg""}",
                         Body([Get]("photoWeb.ashx?action=wx_GetList")))
-        Assert.Equal("{""MSG"":""0"",""Name"":""姓名:" & name & " 身高:175 体重:70"",""IMG1"":""https://images.example/wx_img/1z.jpg"",""IMG2"":""https://images.example/wx_img/1b.jpg"",""statusCode"":200}",
+        Assert.Equal("{""MSG"":""0"",""Name"":""姓名:" & name & " 身高:175 体重:70"",""IMG1"":""https://images.example/wx_img/zoe1z.jpg"",""IMG2"":""https://images.example/wx_img/zoe1b.jpg"",""statusCode"":200}",
                      Body([Get]("photoWeb.ashx?action=wx_GetListorder&id=" & id)))
     End Sub
 

@@ -10,7 +10,8 @@ Public Class HandlerTests
 
     <Fact>
     Public Sub GetImgAnswersOkWithItsCallback()
-        Assert.Equal("cb{""phonenum"":""ok""}", Body([Get]("photoWeb.ashx?action=getImg&Callback=cb")))
+        Assert.Equal("cb({""phonenum"":""ok""})", Body([Get]("photoWeb.ashx?action=getImg&Callback=cb")))
+        Assert.Equal("{""phonenum"":""ok""}", Body([Get]("photoWeb.ashx?action=getImg&Callback=1cb")))
     End Sub
 
     <Fact>
@@ -20,6 +21,9 @@ Public Class HandlerTests
             Assert.Equal(CType(501, HttpStatusCode), response.StatusCode)
             Assert.Contains("""errmsg"":", Body(response))
         Next
+        Dim quoted = [Get]("photoWeb.ashx?action=no%22such")
+        Assert.Equal(CType(501, HttpStatusCode), quoted.StatusCode)
+        Assert.Contains("No""such", CStr(Newtonsoft.Json.Linq.JObject.Parse(Body(quoted))("errmsg")))
     End Sub
 
     <Fact>

@@ -2,11 +2,15 @@ Imports System.Data.SqlClient
 Imports System.Net.Http
 Imports System.Text.RegularExpressions
 
+' One test at a time: the site's uploads are the only writers of BasicsInfo while wx_Uplod's test runs.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Talks to the running site at http://127.0.0.1:8080/ and to its SQL Server stand-in (started by test.sh).
 ''' </summary>
 Module Site
-    Public ReadOnly Client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
+    ' Without cookies, as the mini program's requests come: no session holds one request behind another.
+    Public ReadOnly Client As New HttpClient(New HttpClientHandler With {.UseCookies = False}) With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
     Public ReadOnly SiteRoot As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src"))
 
     Public Function [Get](url As String) As HttpResponseMessage
@@ -17,7 +21,7 @@ Module Site
         Return response.Content.ReadAsStringAsync().Result
     End Function
 
-    ''' <summary>Posts WebForm1.aspx back as its form does: hidden fields from a fresh GET, then the given fields.</summary>
+    ''' <summary>Posts WebForm1.aspx back as its form does: hidden fields from a fresh GET, then the given fields; a file without a name comes with its own headers.</summary>
     Public Function PostBack(fields As Dictionary(Of String, String), Optional file As HttpContent = Nothing, Optional fileName As String = Nothing) As String
         Dim form As New MultipartFormDataContent()
         For Each hidden As Match In Regex.Matches(Body([Get]("WebForm1.aspx")), "name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
@@ -26,7 +30,7 @@ Module Site
         For Each field In fields
             form.Add(New StringContent(field.Value), field.Key)
         Next
-        If file IsNot Nothing Then form.Add(file, "FileUp1", fileName)
+        If fileName IsNot Nothing Then form.Add(file, "FileUp1", fileName) Else If file IsNot Nothing Then form.Add(file)
         Return Body(Client.PostAsync("WebForm1.aspx", form).Result)
     End Function
 

@@ -10,7 +10,7 @@ Public Class UploadTests
     <Fact>
     Public Sub WxGetOpenIDAsksWeChat()
         Dim first = Body([Get]("photoWeb.ashx?action=wx_GetOpenID&code=061abc"))
-        Assert.Matches("^\{""statusCode"":200,""ID"":""o\w+"",""session_key"":""[\w+/=]+""\}$", first)
+        Assert.Matches("^\{""statusCode"":200,""ID"":""o\w+""\}$", first)
         Assert.Equal(first, Body([Get]("photoWeb.ashx?action=wx_GetOpenID&code=061abc")))
         Assert.NotEqual(first, Body([Get]("photoWeb.ashx?action=wx_GetOpenID&code=061abd")))
         Dim refused = [Get]("photoWeb.ashx?action=wx_GetOpenID&code=")
@@ -39,6 +39,13 @@ Public Class UploadTests
             Assert.Equal({&HFF, &HD8}, {bytes(0), bytes(1)})
         Next
         Assert.Contains("""src1"":""https://images.example/wx_img/" & CStr(front(0)) & """,""src2"":""https://images.example/wx_img/" & CStr(back(0)) & """", Body([Get]("photoWeb.ashx?action=wx_GetList")))
+        ' Uploads at the same time each keep their own record.
+        Dim phones = Enumerable.Range(10, 8).Select(Function(i) phone & i).ToArray()
+        Threading.Tasks.Parallel.ForEach(phones, Sub(p) Assert.Equal("{""MSG"":""OK""}", Upload(p, Convert.ToBase64String(Png))))
+        For Each p In phones
+            Dim own = Sql("MTMzc", "select id from BasicsInfo where phonenum = @p0", p)(0).ToString()
+            Assert.NotNull(Sql("MTMzc", "select ImgName from ImgInfo where infoid = @p0 and ImgName like @p1", own, "%" & p & "z.jpg"))
+        Next
         Dim badPhone = phone & "9"
         Assert.Equal("{""MSG"":""False""}", Upload(badPhone, Convert.ToBase64String({1, 2, 3})))
         Assert.Null(Sql("MTMzc", "select id from BasicsInfo where phonenum = @p0", badPhone))
@@ -51,6 +58,11 @@ Public Class UploadTests
         form.Add(New ByteArrayContent(Png), "file", name)
         Assert.True(Client.PostAsync("Uploader.ashx", form).Result.IsSuccessStatusCode)
         Assert.Equal(Png, File.ReadAllBytes(Path.Combine(SiteRoot, "wxImg", name)))
+        Dim script = "up" & Guid.NewGuid().ToString("N") & ".aspx"
+        form = New MultipartFormDataContent()
+        form.Add(New ByteArrayContent(Png), "file", script)
+        Assert.False(Client.PostAsync("Uploader.ashx", form).Result.IsSuccessStatusCode)
+        Assert.False(File.Exists(Path.Combine(SiteRoot, "wxImg", script)))
     End Sub
 
     <Fact>
@@ -65,6 +77,13 @@ Public Class UploadTests
         For Each code In {"../../" & outside, "..\..\" & outside}
             Assert.Contains("Invalid file name.", PostBack(New Dictionary(Of String, String) From {{"txtOScode", code}, {"btnMpic", "上传"}}, New ByteArrayContent(Png), "photo.png"))
         Next
+        For Each name In {"photo.aspx", "photo"}
+            Assert.Contains("Invalid file name.", PostBack(New Dictionary(Of String, String) From {{"txtOScode", outside}, {"btnMpic", "上传"}}, New ByteArrayContent(Png), name))
+        Next
+        ' No file chosen: the browser still sends the field, with an empty file name.
+        Dim none As New ByteArrayContent({})
+        none.Headers.ContentDisposition = New Headers.ContentDispositionHeaderValue("form-data") With {.Name = """FileUp1""", .FileName = """"""}
+        Assert.DoesNotContain("Exception", PostBack(New Dictionary(Of String, String) From {{"txtOScode", outside}, {"btnMpic", "上传"}}, none))
         Assert.False(File.Exists(Path.Combine(SiteRoot, outside & ".png")))
         Assert.Empty(Directory.GetFiles(SiteRoot, outside & "*", SearchOption.AllDirectories))
     End Sub
