@@ -30,7 +30,11 @@ Module Site
         For Each field In fields
             form.Add(New StringContent(field.Value), field.Key)
         Next
-        If fileName IsNot Nothing Then form.Add(file, "FileUp1", fileName) Else If file IsNot Nothing Then form.Add(file)
+        If fileName IsNot Nothing Then
+            form.Add(file, "FileUp1", fileName)
+        ElseIf file IsNot Nothing Then
+            form.Add(file)
+        End If
         Return Body(Client.PostAsync("WebForm1.aspx", form).Result)
     End Function
 
