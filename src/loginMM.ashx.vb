@@ -18,20 +18,20 @@ Partial Public Class loginMM
         Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(sql, conn)
         cmd.Parameters.AddWithValue("@braname", If(noStr, ""))
         '验证密码
-        Dim arrNm As String = ""
+        Dim cardPwdStr As String = ""
 
         conn.Open()
         da.SelectCommand = cmd
         dt.Reset()
         da.Fill(dt)
         If dt.Rows.Count > 0 Then
-            arrNm = dt.Rows(0).Item("bramanager").ToString.Trim
+            cardPwdStr = dt.Rows(0).Item("bramanager").ToString.Trim
             bramanagerCID = CInt(dt.Rows(0).Item("C_ID").ToString.Trim)
         End If
         conn.Close()
 
 
-        If dt.Rows.Count > 0 AndAlso arrNm = pwdStr Then
+        If dt.Rows.Count > 0 AndAlso cardPwdStr = pwdStr Then
             sPath = noStr + dt.Rows(0).Item("bratip").ToString.Trim
             bok = True
         End If

@@ -22,7 +22,7 @@ Partial Public Class photoWeb
     Dim localFilename As String = "<yourLocalFilename>"
     Dim downloadFilename As String = "<yourDownloadFilename>"
     ' Keeps each upload's insert and its MAX(id) together, so that two uploads don't take the same id.
-    Shared ReadOnly uplodLock As New Object()
+    Shared ReadOnly uploadLock As New Object()
 
     Public Sub Get_photo(ByVal context As HttpContext)
 
@@ -165,9 +165,8 @@ Partial Public Class photoWeb
         If Not callbackName.IsMatch(callback) Then callback = ""
         result.Add("statusCode", 200)
         result.Add("ID", ID)
-        Dim O As JavaScriptSerializer = New JavaScriptSerializer()
 
-        context.Response.Write(If(callback = "", O.Serialize(result), callback + "(" + O.Serialize(result) + ")"))
+        context.Response.Write(If(callback = "", jss.Serialize(result), callback + "(" + jss.Serialize(result) + ")"))
     End Sub
 
     Public Sub Wx_Uplod2(ByVal context As HttpContext)
@@ -194,26 +193,26 @@ Partial Public Class photoWeb
 
         If Not img1 = "F" And Not img2 = "F" Then
 
-            Dim turn = New SqlConnection(strConnBase)
-            turn.Open()
+            Dim conn = New SqlConnection(strConnBase)
+            conn.Open()
             Dim da As SqlDataAdapter = New SqlDataAdapter()
             Dim dt As DataTable = New DataTable("temp")
             Dim t = DateTime.Now.ToString()
             sql = "insert into BasicsInfo (Height,Weight,Sex,Name,State,CreateTime,phonenum)values(@Height,@Weight,@Sex,@Name,1,@CreateTime,@phonenum)"
 
-            Dim sqlcmd2 As SqlCommand = New SqlCommand(sql, turn)
+            Dim sqlcmd2 As SqlCommand = New SqlCommand(sql, conn)
             sqlcmd2.Parameters.AddWithValue("@Height", If(g, ""))
             sqlcmd2.Parameters.AddWithValue("@Weight", If(z, ""))
             sqlcmd2.Parameters.AddWithValue("@Sex", If(sex, ""))
             sqlcmd2.Parameters.AddWithValue("@Name", If(name, ""))
             sqlcmd2.Parameters.AddWithValue("@CreateTime", t)
             sqlcmd2.Parameters.AddWithValue("@phonenum", If(phone, ""))
-            SyncLock uplodLock
+            SyncLock uploadLock
                 sqlcmd2.ExecuteNonQuery()
 
 
                 sql = "select MAX(id) as id  from BasicsInfo"
-                Dim sqlcmd As SqlCommand = New SqlCommand(sql, turn)
+                Dim sqlcmd As SqlCommand = New SqlCommand(sql, conn)
 
                 da.SelectCommand = sqlcmd
                 dt.Reset()
@@ -224,20 +223,20 @@ Partial Public Class photoWeb
             Dim id As String = dt.Rows(0)("id")
 
             sql = "insert into ImgInfo (ImgName,ImgUrl,BasicsInfo_ID,infoid)values(@ImgName,@ImgUrl,@BasicsInfo_ID,@infoid)"
-            Dim sqlcmd3 As SqlCommand = New SqlCommand(sql, turn)
+            Dim sqlcmd3 As SqlCommand = New SqlCommand(sql, conn)
             sqlcmd3.Parameters.AddWithValue("@ImgName", img1)
             sqlcmd3.Parameters.AddWithValue("@ImgUrl", strWxImg + img1)
             sqlcmd3.Parameters.AddWithValue("@BasicsInfo_ID", If(cardid, ""))
             sqlcmd3.Parameters.AddWithValue("@infoid", id)
             sqlcmd3.ExecuteNonQuery()
             sql = "insert into ImgInfo (ImgName,ImgUrl,BasicsInfo_ID,infoid)values(@ImgName,@ImgUrl,@BasicsInfo_ID,@infoid)"
-            Dim sqlcmd4 As SqlCommand = New SqlCommand(sql, turn)
+            Dim sqlcmd4 As SqlCommand = New SqlCommand(sql, conn)
             sqlcmd4.Parameters.AddWithValue("@ImgName", img2)
             sqlcmd4.Parameters.AddWithValue("@ImgUrl", strWxImg + img2)
             sqlcmd4.Parameters.AddWithValue("@BasicsInfo_ID", If(cardid, ""))
             sqlcmd4.Parameters.AddWithValue("@infoid", id)
             sqlcmd4.ExecuteNonQuery()
-            turn.Close()
+            conn.Close()
             result.Add("MSG", "OK")
 
         Else
@@ -253,9 +252,8 @@ Partial Public Class photoWeb
         End Try
         If (callback = Nothing) Then callback = If(context.Request("jsonpCallback"), "")
         If Not callbackName.IsMatch(callback) Then callback = ""
-        Dim O As JavaScriptSerializer = New JavaScriptSerializer()
 
-        context.Response.Write(If(callback = "", O.Serialize(result), callback + "(" + O.Serialize(result) + ")"))
+        context.Response.Write(If(callback = "", jss.Serialize(result), callback + "(" + jss.Serialize(result) + ")"))
 
 
     End Sub
@@ -552,12 +550,12 @@ Partial Public Class photoWeb
         sqlcmd.Parameters.AddWithValue("@id", If(id, ""))
 
         da.SelectCommand = sqlcmd
-        Dim rqc As DataTable = New DataTable("tmp")
-        rqc.Reset()
-        da.Fill(rqc)
-        Dim uv As String = rqc.Rows(0)("Height").ToString()
-        uh = rqc.Rows(0)("Weight").ToString()
-        us = rqc.Rows(0)("sex").ToString()
+        Dim info As DataTable = New DataTable("tmp")
+        info.Reset()
+        da.Fill(info)
+        Dim uv As String = info.Rows(0)("Height").ToString()
+        uh = info.Rows(0)("Weight").ToString()
+        us = info.Rows(0)("sex").ToString()
 
         Dim Sqlcmd1 As SqlCommand = New SqlCommand(sql1, conn)
         Sqlcmd1.Parameters.AddWithValue("@id", If(id, ""))

@@ -32,13 +32,13 @@ Public Class ClassTests
 
     Private Class LanguagePage
         Inherits BasePage
-        Public Culture, UICulture As String
+        Public ThreadCulture, ThreadUICulture As String
         ' As a compiled page does: culture first, before the page's lifecycle restores it.
         Protected Overrides Sub FrameworkInitialize()
             MyBase.FrameworkInitialize()
             InitializeCulture()
-            Culture = Thread.CurrentThread.CurrentCulture.Name
-            UICulture = Thread.CurrentThread.CurrentUICulture.Name
+            ThreadCulture = Thread.CurrentThread.CurrentCulture.Name
+            ThreadUICulture = Thread.CurrentThread.CurrentUICulture.Name
         End Sub
     End Class
 
@@ -68,16 +68,16 @@ Public Class ClassTests
     <Fact>
     Public Sub BasePageTakesCookieThenBrowserThenEnglish()
         Dim context As HttpContext = Nothing
-        Assert.Equal("fr-FR", Open("de-DE,en;q=0.5", "fr-FR", context).Culture)
+        Assert.Equal("fr-FR", Open("de-DE,en;q=0.5", "fr-FR", context).ThreadCulture)
         Assert.Equal(0, context.Response.Cookies.Count)
         Dim page = Open("de-DE,en;q=0.5", Nothing, context)
-        Assert.Equal({"de-DE", "de-DE"}, {page.Culture, page.UICulture})
+        Assert.Equal({"de-DE", "de-DE"}, {page.ThreadCulture, page.ThreadUICulture})
         Assert.Equal("de-DE", context.Response.Cookies("global").Value)
         page = Open(Nothing, Nothing, context)
-        Assert.Equal({"en-US", "en-US"}, {page.Culture, page.UICulture})
-        Assert.Equal("en-GB", Open("en-GB;q=0.8,de", Nothing, context).Culture)
+        Assert.Equal({"en-US", "en-US"}, {page.ThreadCulture, page.ThreadUICulture})
+        Assert.Equal("en-GB", Open("en-GB;q=0.8,de", Nothing, context).ThreadCulture)
         Assert.Equal("en-GB", context.Response.Cookies("global").Value)
-        Assert.Equal("en-US", Open("de-DE", "no-such-culture", context).Culture)
+        Assert.Equal("en-US", Open("de-DE", "no-such-culture", context).ThreadCulture)
     End Sub
 
     Private Sub Points(ParamArray p As Single())
