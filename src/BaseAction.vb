@@ -28,7 +28,7 @@ Public Class BaseAction : Implements IHttpHandler, IRequiresSessionState
             End If
             method.Invoke(Me, New Object() {context})
         Catch ex As Exception
-            context.Response.StatusCode = "501"
+            context.Response.StatusCode = 501
             Dim info As String = ex.Message
             If (Not ex.InnerException Is Nothing) Then
                 info = ex.InnerException.Message

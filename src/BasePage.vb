@@ -16,13 +16,13 @@ Public Class BasePage
     ''' </summary>
     Protected Overrides Sub InitializeCulture()
         Dim myLanguage As String = String.Empty
-        If Request.Cookies.[Get]("global") Is Nothing Then
+        If Request.Cookies.Get("global") Is Nothing Then
             If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
                 myLanguage = Request.UserLanguages(0).Split(";"c)(0).Trim()
             End If
             CreateCookies(myLanguage)
         Else
-            myLanguage = Request.Cookies.[Get]("global").Value.[ToString]().Trim()
+            myLanguage = Request.Cookies.Get("global").Value.Trim()
         End If
         If myLanguage <> String.Empty AndAlso CultureInfo.GetCultures(CultureTypes.AllCultures).Any(Function(c) String.Equals(c.Name, myLanguage, StringComparison.OrdinalIgnoreCase)) Then
             Thread.CurrentThread.CurrentUICulture = New CultureInfo(myLanguage)
@@ -52,13 +52,13 @@ Public Class BasePage
     ''' <returns>Cookie值</returns>
     Public Function GetLanguage()
         Dim myLanguage As String = String.Empty
-        If Request.Cookies.[Get]("global") Is Nothing Then
+        If Request.Cookies.Get("global") Is Nothing Then
             If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
                 myLanguage = Request.UserLanguages(0).Split(";"c)(0).Trim()
             End If
             CreateCookies(myLanguage)
         Else
-            myLanguage = Request.Cookies.[Get]("global").Value.[ToString]().Trim()
+            myLanguage = Request.Cookies.Get("global").Value.Trim()
         End If
         Return myLanguage
     End Function

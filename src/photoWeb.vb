@@ -146,13 +146,11 @@ Partial Public Class photoWeb
         Dim iv = context.Request("iv")
         Dim encryptedData = context.Request("encryptedData")
         Dim result = New Dictionary(Of String, Object)()
-        Dim web As WebClient = New WebClient()
         Dim url2 = strWxApi + "/sns/jscode2session?appid=<yourAppId>" +
      "&secret=<yourAppSecret>&js_code=" + code +
       "&grant_type=authorization_code"
 
         Dim res As Object = Wx_POST(url2)
-        Dim session_key As String = res("session_key")
         Dim ID As String = res("openid")
 
         Dim callback As String = ""
@@ -260,7 +258,6 @@ Partial Public Class photoWeb
 
     Public Function Wx_POST(Url As String)
         Dim webClient As New System.Net.WebClient
-        Dim postUrl As String = Url
         Dim postData As String = "" '这里对应的是账号登陆需要的参数
         Dim byteArray As Byte() = Encoding.UTF8.GetBytes(postData) '转化
 
@@ -270,19 +267,17 @@ Partial Public Class photoWeb
         Dim responseData As Byte()
 
 
-        responseData = webClient.UploadData(postUrl, "POST", byteArray) '得到返回字符流
+        responseData = webClient.UploadData(Url, "POST", byteArray) '得到返回字符流
         webClient.Dispose()
         Dim srcString As String = Encoding.UTF8.GetString(responseData) '解码
 
         Dim js As JavaScriptSerializer = New JavaScriptSerializer()
-        Dim temp As Object = js.DeserializeObject(srcString)
-        Return temp
+        Return js.DeserializeObject(srcString)
     End Function
 
 
     Public Function SavePhoto(bs64 As String, Phone As String, code As String) As String
         Try
-            Dim filename = bs64
             Dim ph = code & DateDiff("s", "1970-01-01 00:00:00", Now()) & Phone
             Dim arr As Byte()
             arr = System.Convert.FromBase64String(bs64)
@@ -312,10 +307,9 @@ Partial Public Class photoWeb
 
 
         Dim sql As String = "select * from BasicsInfo where id=@id"
-        Dim pubconnstr = strConnBase
 
         Dim da As SqlDataAdapter = New SqlDataAdapter()
-        Dim conn As SqlConnection = New SqlConnection(pubconnstr)
+        Dim conn As SqlConnection = New SqlConnection(strConnBase)
         conn.Open()
         Dim sqlcmd As SqlCommand = New SqlCommand(sql, conn)
         sqlcmd.Parameters.AddWithValue("@id", If(id, ""))
@@ -419,12 +413,11 @@ Partial Public Class photoWeb
         Dim id As String = context.Request("id")
         Dim likeCloth As String = context.Request("likeCloth")
         Dim re = New Dictionary(Of String, Object)()
-        Dim img As String
         Dim uv As String
         Dim uh As String
         Dim sql As String = "select * from BasicsInfo where id=@id"
         Dim sql1 As String = "select * from ImgInfo where infoid=@id"
-        Dim sql2 As String = "select * from BasicDictionary where DDID='" + CStr(7) + "'"
+        Dim sql2 As String = "select * from BasicDictionary where DDID='7'"
 
         Dim conn As SqlConnection = New SqlConnection(strConnBase)
         Dim da As SqlDataAdapter = New SqlDataAdapter()
@@ -536,12 +529,11 @@ Partial Public Class photoWeb
         Dim id As String = context.Request("id")
         Dim likeCloth As String = context.Request("likeCloth")
         Dim re = New Dictionary(Of String, Object)()
-        Dim img As String
         Dim uh As String
         Dim us As String
         Dim sql As String = "select * from BasicsInfo where id=@id"
         Dim sql1 As String = "select * from ImgInfo where infoid=@id"
-        Dim sql2 As String = "select * from BasicDictionary where 参考类型='DATA' and ='" + CStr(7) + "'"
+        Dim sql2 As String = "select * from BasicDictionary where 参考类型='DATA' and ='7'"
 
         Dim conn As SqlConnection = New SqlConnection(strConnBase)
         Dim da As SqlDataAdapter = New SqlDataAdapter()
